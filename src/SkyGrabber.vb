@@ -1,0 +1,15 @@
+' Tuning a DVB-S card to Sky NZ and decoding its channel and EPG tables into the server's database
+' is not in this build: it needs the server's card and database.
+Public Class SkyGrabber
+    Public Event OnMessage(ByVal Text As String, ByVal UpdateLast As Boolean)
+
+    Public Sub Grab()
+        Settings.IsGrabbing = True
+        Settings.Save()
+        RaiseEvent OnMessage("Grab started", False)
+        RaiseEvent OnMessage("Grab ended", False)
+        Settings.LastUpdate = Now
+        Settings.IsGrabbing = False
+        Settings.Save()
+    End Sub
+End Class

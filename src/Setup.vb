@@ -27,6 +27,7 @@ Public Class Setup
         For Each box In Panel.Controls.OfType(Of CheckBox)()
             GetType(Settings).GetField(box.Text).SetValue(Nothing, box.Checked)
         Next
+        ' Its text, as Mono's Value misses a typed number.
         Settings.UpdateInterval = UpdateInterval.Text
         Settings.UpdateTime = UpdateTime.Value
         Settings.Save()

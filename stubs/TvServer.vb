@@ -36,7 +36,6 @@ Namespace SetupTv
     End Class
 End Namespace
 
-' Loads the plugins beside it, and shows their sections with "setup", else runs them.
 Module TvServer
     Sub Main(ByVal args As String())
         Dim plugins As New List(Of TvEngine.ITvServerPlugin)

@@ -1,4 +1,4 @@
-' Shared, so the tick sees what the grabber sets; kept as Name=Value lines in SkyNZ.ini.
+' Shared, so the tick sees what the grabber sets; kept in SkyNZ.ini.
 Public Class Settings
     Public Shared AutoUpdate, EveryHour, IsGrabbing, Mon, Tue, Wed, Thu, Fri, Sat, Sun As Boolean
     Public Shared UpdateInterval As Integer

@@ -1,4 +1,3 @@
-' The plugin's section in the setup program, saved when it is left.
 Public Class Setup
     Inherits SetupTv.SectionSettings
 
@@ -8,7 +7,7 @@ Public Class Setup
 
     Public Sub New()
         For Each setting In {"AutoUpdate", "EveryHour", "Mon", "Tue", "Wed", "Thu", "Fri", "Sat", "Sun"}
-            Panel.Controls.Add(New CheckBox With {.Text = setting, .AutoSize = True})
+            Panel.Controls.Add(New CheckBox With {.Text = setting})
         Next
         Panel.Controls.AddRange({UpdateInterval, UpdateTime})
         Controls.Add(Panel)

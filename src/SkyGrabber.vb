@@ -1,5 +1,4 @@
-' Tuning a DVB-S card to Sky NZ and decoding its channel and EPG tables into the server's database
-' is not in this build: it needs the server's card and database.
+' Tuning a DVB-S card to Sky NZ and decoding its tables into the server's database is not here.
 Public Class SkyGrabber
     Public Event OnMessage(ByVal Text As String, ByVal UpdateLast As Boolean)
 

@@ -90,10 +90,12 @@ Public Class Sky_NZGrabber
     End Sub
 
     Public Sub [Stop]() Implements ITvServerPlugin.Stop
-        ' Stopped before the fields are cleared, since OnTick reads both.
-        timer.Stop()
-        settings = Nothing
-        skygrabber = Nothing
+        ' Under the tick's lock, so no running or queued tick reads the cleared fields.
+        SyncLock Me
+            timer.Stop()
+            settings = Nothing
+            skygrabber = Nothing
+        End SyncLock
     End Sub
 
     Public ReadOnly Property [Version]() As String Implements ITvServerPlugin.Version
@@ -111,7 +113,9 @@ Public Class Sky_NZGrabber
     End Sub
 
     Private Sub timer_Elapsed(ByVal sender As Object, ByVal e As ElapsedEventArgs) Handles timer.Elapsed
-        OnTick()
+        SyncLock Me
+            If settings IsNot Nothing Then OnTick()
+        End SyncLock
     End Sub
 
 End Class

@@ -1,4 +1,3 @@
-' Drives the plugin as the server does.
 Public Class PluginTests
     Dim Plugin As New Sky_NZGrabber
 
@@ -20,6 +19,9 @@ Public Class PluginTests
         Assert.False(Grabs(Now.AddHours(-5)))
         Assert.True(Grabs(Now.AddHours(-7)))
         Assert.False(Settings.IsGrabbing)
+        Plugin.Stop()
+        Settings.LastUpdate = Date.MinValue
+        Plugin.GetType().GetMethod("timer_Elapsed", 36).Invoke(Plugin, {Nothing, Nothing})
     End Sub
 
     <Fact> Public Sub DailyGrabsOnACheckedDayOnce()

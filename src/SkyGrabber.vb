@@ -1,4 +1,4 @@
-' Tuning a DVB-S card to Sky NZ and decoding its tables into the server's database is not here.
+' Tuning a DVB-S card and decoding its tables into the server's database is not here.
 Public Class SkyGrabber
     Public Event OnMessage(ByVal Text As String, ByVal UpdateLast As Boolean)
 

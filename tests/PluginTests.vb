@@ -21,7 +21,7 @@ Public Class PluginTests
         Assert.False(Settings.IsGrabbing)
         Plugin.Stop()
         Settings.LastUpdate = Date.MinValue
-        Plugin.GetType().GetMethod("timer_Elapsed", 36).Invoke(Plugin, {Nothing, Nothing})
+        Plugin.GetType().GetMethod("timer_Elapsed", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Plugin, {Nothing, Nothing})
     End Sub
 
     <Fact> Public Sub DailyGrabsOnACheckedDayOnce()
